@@ -284,7 +284,7 @@ Public Class Structures
 				Dim _FileType As UploadFile.FileTypes = CType(_fileTypeInt, FileTypes)
 				' All dots are removed and the case is ignored, so ".JPG" matches jpg. "jpg" and
 				' "jpeg" are separate members, and an unlisted extension leaves NotSet.
-				If [Enum].GetName(GetType(FileTypes), _FileType).ToLower = Replace(_fileExtension, ".", "").ToLower Then
+				If [Enum].GetName(GetType(FileTypes), _FileType).ToLower = LCase(Replace(_fileExtension, ".", "")) Then
 					Me.FileType = _FileType
 				End If
 			Next
@@ -307,7 +307,7 @@ Public Class Structures
 
 			For Each _fileTypeInt As Integer In [Enum].GetValues(GetType(FileTypes))
 				Dim _FileType As UploadFile.FileTypes = CType(_fileTypeInt, FileTypes)
-				If [Enum].GetName(GetType(FileTypes), _FileType).ToLower = Replace(fileExtension, ".", "").ToLower Then
+				If [Enum].GetName(GetType(FileTypes), _FileType).ToLower = LCase(Replace(fileExtension, ".", "")) Then
 					Me.FileType = _FileType
 					Exit For
 				End If
