@@ -79,6 +79,17 @@ Public Class Scripts
         page.ClientScript.RegisterStartupScript(page.GetType(), key, script, True)
     End Sub
 
+    Public Shared Sub RegStartupScript(ByVal script As String, ByVal usingScriptManager As Boolean, Optional ByVal key As String = "")
+        Dim page As Page = CType(HttpContext.Current.CurrentHandler, Page)
+        If key = "" Then key = Common.NewGUID(8)
+        ' Through ScriptManager the script also reaches an UpdatePanel's partial postback.
+        If usingScriptManager Then
+            ScriptManager.RegisterStartupScript(page, page.GetType(), key, script, True)
+        Else
+            page.ClientScript.RegisterStartupScript(page.GetType(), key, script, True)
+        End If
+    End Sub
+
     Public Shared Sub SetInnerHTML(containerClientID As String, html As String, className As String, jQuery As Boolean, Optional timeOut As Integer = 0)
         RegStartupScript(GetInnerHtmlScript(containerClientID, html, className, jQuery, timeOut))
     End Sub
