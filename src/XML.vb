@@ -20,18 +20,22 @@ Public Class XML
         xmlDoc.Load(xmlPath)
         Dim root As XmlNode = xmlDoc.DocumentElement
 
-        ' Only the value child of the field whose id child is software_folder_path is changed.
-        Dim nodeSoftwareFolderPath As XmlNode = root.SelectSingleNode("field[id=""software_folder_path""]")
+        ' Only the value child of the node that selectNodeXPath selects under the root is changed,
+        ' e.g. field[id="software_folder_path"].
+        Dim updated As Boolean = False
+        Dim nodeSoftwareFolderPath As XmlNode = root.SelectSingleNode(selectNodeXPath)
         If nodeSoftwareFolderPath IsNot Nothing Then
             Dim nodeValue As XmlNode = nodeSoftwareFolderPath.SelectSingleNode("value")
             If nodeValue IsNot Nothing Then
                 nodeValue.InnerText = value
+                updated = True
             End If
         End If
 
         ' Saves over the source file even when no matching field or value node was found, so the
-        ' file is rewritten unchanged.
+        ' file is rewritten unchanged and False is returned.
         xmlDoc.Save(xmlPath)
+        Return updated
     End Function
 
     ''' <summary>
@@ -129,9 +133,9 @@ Public Class XML
 
     Public Class XMLResponse
         ''' <summary>
-        ''' A Shared field, so every instance builds into and sends the same document.
+        ''' Each instance builds into and sends its own document.
         ''' </summary>
-        Friend Shared xmlDoc As XmlDocument
+        Friend xmlDoc As XmlDocument
 
         Public WriteOnly Property RootNodeName As String
             Set(value As String)

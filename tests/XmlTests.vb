@@ -3,14 +3,16 @@ Imports System.Xml
 Public Class XmlTests
 
     <Fact>
-    Public Sub SetNodeValueSavesTheSoftwareFolderPath()
+    Public Sub SetNodeValueSavesTheSelectedField()
         Dim file = IO.Path.GetTempFileName()
         IO.File.WriteAllText(file, "<settings><field><id>other</id><value>x</value></field><field><id>software_folder_path</id><value>old</value></field></settings>")
-        HelpersBrileVia.XML.SetNodeValue(file, "", "/opt/app")
+        Assert.True(HelpersBrileVia.XML.SetNodeValue(file, "field[id='software_folder_path']", "/opt/app"))
+        Assert.True(HelpersBrileVia.XML.SetNodeValue(file, "field[id='other']", "y"))
+        Assert.False(HelpersBrileVia.XML.SetNodeValue(file, "field[id='none']", "z"))
         Dim doc As New XmlDocument()
         doc.Load(file)
         IO.File.Delete(file)
-        Assert.Equal("x", doc.SelectSingleNode("//field[id='other']/value").InnerText)
+        Assert.Equal("y", doc.SelectSingleNode("//field[id='other']/value").InnerText)
         Assert.Equal("/opt/app", doc.SelectSingleNode("//field[id='software_folder_path']/value").InnerText)
     End Sub
 
