@@ -104,7 +104,8 @@ Public Class Structures
 								Me.TranslationsRights.Add(New Structures.Agent.TranslationsRight With {
 															   .LanguageCode = CInt(_LanguageCode),
 															   .Read = _Read,
-															   .Write = _Write})
+															   .Write = _Write,
+															   .Delete = _Delete})
 							End If
 						Catch ex As Exception
 						End Try
@@ -184,7 +185,8 @@ Public Class Structures
 								Me.TranslationsRights.Add(New Structures.Agent.TranslationsRight With {
 														  .LanguageCode = CInt(_LanguageCode),
 														  .Read = _Read,
-														  .Write = _Write})
+														  .Write = _Write,
+														  .Delete = _Delete})
 							End If
 						Catch ex As Exception
 						End Try

@@ -2,13 +2,13 @@ Public Class StructuresTests
 
     <Fact>
     Public Sub AgentParsesRightsSchemesAndTranslations()
-        Dim a As New Structures.Agent("g", Enums.AgentType.Agent, "1;2;3", "KEY,True,True,False;3,True;x,True", "Ann", "Lee", "a@b.c", Now, "", 7, "Co", Enums.Language.eng)
+        Dim a As New Structures.Agent("g", Enums.AgentType.Agent, "1;2;3", "KEY,True,True,False;3,True,False,True;x,True", "Ann", "Lee", "a@b.c", Now, "", 7, "Co", Enums.Language.eng)
         Assert.Equal(New Object() {1, 2, 3}, a.Rights.ToArray())
         Assert.Equal("Ann Lee", a.Name)
         Assert.Equal(2, a.TranslationsRights.Count)
         Assert.True(a.TranslationsRights(0).IsKey AndAlso a.TranslationsRights(0).Write AndAlso Not a.TranslationsRights(0).Delete)
         Assert.Equal(3, CInt(a.TranslationsRights(1).LanguageCode))
-        Assert.True(a.TranslationsRights(1).Read AndAlso Not a.TranslationsRights(1).Write)
+        Assert.True(a.TranslationsRights(1).Read AndAlso Not a.TranslationsRights(1).Write AndAlso a.TranslationsRights(1).Delete)
 
         Dim s As New Structures.Agent("g", Enums.AgentType.Agent, "", "a;b", "Ann", "Lee", "", Now)
         Assert.Empty(s.Rights)
@@ -17,6 +17,7 @@ Public Class StructuresTests
         Dim l As New Structures.Agent("g", Enums.AgentType.Agent, Enums.AgentLevel.NotSet, "4", Nothing, "", "", "", Now, "", 0, "", Enums.Language.eng)
         Assert.Equal(New Object() {4}, l.Rights.ToArray())
         Assert.Empty(l.TranslationsRights)
+        Assert.True(New Structures.Agent("g", Enums.AgentType.Agent, Enums.AgentLevel.NotSet, "", "5,False,False,True", "", "", "", Now, "", 0, "", Enums.Language.eng).TranslationsRights(0).Delete)
     End Sub
 
     <Fact>
