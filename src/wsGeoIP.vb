@@ -30,22 +30,22 @@ Public Class wsGeoIP
         Public Shared Function GetGeoIpInfo(ipAddress As String, timeout As Integer) As GeoIpInfo
             Dim result As New GeoIpInfo()
             Dim serviceUrl As String = "http://ip-json.rhcloud.com/xml/" & ipAddress
-            ' It starts as OK, so if the read throws before changing it, the empty result from the
-            ' Catch still reports OK.
+            ' The read sets it. The Catch copies only an error status, so when the read throws
+            ' before setting it, or the answer does not parse, the result's status stays 0.
             Dim statuscode As HttpStatusCode = HttpStatusCode.OK
             Dim xmlContent As String = ""
             Try
                 xmlContent = HelpersBrileVia.HTTP.ReadFromURL(statuscode, serviceUrl, timeout)
                 If statuscode = HttpStatusCode.OK Then
                     Dim parseError As Exception = Nothing
-                    ' parseError is not examined. If XMLtoGeneric returns Nothing, the next line
-                    ' throws and the Catch returns an empty result.
+                    ' parseError is not examined. If XMLtoGeneric returns Nothing, the line after
+                    ' End If throws and the Catch returns an empty result.
                     result = HelpersBrileVia.Data.XMLtoGeneric(Of GeoIpInfo)(xmlContent, "Response", parseError)
-                    result.HttpRequestStatusCode = statuscode
                 End If
+                result.HttpRequestStatusCode = statuscode
             Catch ex As Exception
                 Dim newresult As New GeoIpInfo()
-                newresult.HttpRequestStatusCode = statuscode
+                If statuscode <> HttpStatusCode.OK Then newresult.HttpRequestStatusCode = statuscode
                 result = newresult
             End Try
             Return result
@@ -84,11 +84,11 @@ Public Class wsGeoIP
                     Dim parseError As Exception = Nothing
                     ' The document root must be named Response.
                     result = HelpersBrileVia.Data.XMLtoGeneric(Of GeoIpInfo)(xmlContent, "Response", parseError)
-                    result.HttpRequestStatusCode = statuscode
                 End If
+                result.HttpRequestStatusCode = statuscode
             Catch ex As Exception
                 Dim newresult As New GeoIpInfo()
-                newresult.HttpRequestStatusCode = statuscode
+                If statuscode <> HttpStatusCode.OK Then newresult.HttpRequestStatusCode = statuscode
                 result = newresult
             End Try
             Return result

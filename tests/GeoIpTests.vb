@@ -18,7 +18,7 @@ Public Class GeoIpTests
     End Sub
 
     <Fact>
-    Public Sub FreeGeoIPReadsTheRowOrReportsTheErrorStatus()
+    Public Sub FreeGeoIPReadsTheRowOrReportsTheFailure()
         Dim info = wsGeoIP.FreeGeoIP.GetGeoIpInfo("192.0.2.9", 5000)
         Assert.Equal({"OK", "192.0.2.9", "IT", "Milan", "20121"}, {info.HttpRequestStatusCode.ToString(), info.IP, info.CountryCode, info.City, info.ZipCode})
         Assert.Equal(9.19, info.Longitude)
@@ -26,6 +26,13 @@ Public Class GeoIpTests
         Assert.Equal(HttpStatusCode.NotFound, bad.HttpRequestStatusCode)
         Assert.Null(bad.IP)
         Assert.Null(bad.City)
+        Dim proxy = WebRequest.DefaultWebProxy
+        WebRequest.DefaultWebProxy = New WebProxy("127.0.0.1", 1)
+        Try
+            Assert.Equal(0, CInt(wsGeoIP.FreeGeoIP.GetGeoIpInfo("192.0.2.9", 5000).HttpRequestStatusCode))
+        Finally
+            WebRequest.DefaultWebProxy = proxy
+        End Try
     End Sub
 
     <Fact>
