@@ -10,7 +10,7 @@ Public Class wsGeoIP
     Public Class RHCloud___DO_NOT_USE_IT
         ''' <summary>
         ''' The XmlElement names map the service's element names onto these properties.
-        ''' HttpRequestStatusCode is filled in by GetGeoIpInfo after parsing.
+        ''' HttpRequestStatusCode is filled in by GetGeoIpInfo with the read's status.
         ''' </summary>
         Public Class GeoIpInfo
             Public Property HttpRequestStatusCode As HttpStatusCode
