@@ -35,18 +35,17 @@ Public Class wsGeoIP
             Dim statuscode As HttpStatusCode = HttpStatusCode.OK
             Dim xmlContent As String = ""
             Try
-                xmlContent = HelpersBrileVia.HTTP.ReadFromURL(statuscode, serviceUrl, timeout)
+                xmlContent = HTTP.ReadFromURL(statuscode, serviceUrl, timeout)
                 If statuscode = HttpStatusCode.OK Then
                     Dim parseError As Exception = Nothing
                     ' parseError is not examined. If XMLtoGeneric returns Nothing, the line after
                     ' End If throws and the Catch returns an empty result.
-                    result = HelpersBrileVia.Data.XMLtoGeneric(Of GeoIpInfo)(xmlContent, "Response", parseError)
+                    result = Data.XMLtoGeneric(Of GeoIpInfo)(xmlContent, "Response", parseError)
                 End If
                 result.HttpRequestStatusCode = statuscode
             Catch ex As Exception
-                Dim newresult As New GeoIpInfo()
-                If statuscode <> HttpStatusCode.OK Then newresult.HttpRequestStatusCode = statuscode
-                result = newresult
+                result = New GeoIpInfo()
+                If statuscode <> HttpStatusCode.OK Then result.HttpRequestStatusCode = statuscode
             End Try
             Return result
         End Function
@@ -79,17 +78,16 @@ Public Class wsGeoIP
             Dim statuscode As HttpStatusCode = HttpStatusCode.OK
             Dim xmlContent As String = ""
             Try
-                xmlContent = HelpersBrileVia.HTTP.ReadFromURL(statuscode, serviceUrl, timeout)
+                xmlContent = HTTP.ReadFromURL(statuscode, serviceUrl, timeout)
                 If statuscode = HttpStatusCode.OK Then
                     Dim parseError As Exception = Nothing
                     ' The document root must be named Response.
-                    result = HelpersBrileVia.Data.XMLtoGeneric(Of GeoIpInfo)(xmlContent, "Response", parseError)
+                    result = Data.XMLtoGeneric(Of GeoIpInfo)(xmlContent, "Response", parseError)
                 End If
                 result.HttpRequestStatusCode = statuscode
             Catch ex As Exception
-                Dim newresult As New GeoIpInfo()
-                If statuscode <> HttpStatusCode.OK Then newresult.HttpRequestStatusCode = statuscode
-                result = newresult
+                result = New GeoIpInfo()
+                If statuscode <> HttpStatusCode.OK Then result.HttpRequestStatusCode = statuscode
             End Try
             Return result
         End Function
@@ -125,21 +123,21 @@ Public Class wsGeoIP
             Try
                 ' Nothing if the root is not Response. Reading item then throws, and the Catch
                 ' returns an empty result.
-                Dim item As XElement = xmlResponses.Elements(XName.[Get]("Response", "")).FirstOrDefault()
+                Dim item As XElement = xmlResponses.Elements("Response").FirstOrDefault()
                 Dim result As New GeoIpInfo()
                 ' Value on the element sequence gives the first match's text, or Nothing when the
                 ' element is absent.
-                result.IP = item.Elements(XName.[Get]("IP", "")).Value
-                result.CountryCode = item.Elements(XName.[Get]("CountryCode", "")).Value
-                result.CountryName = item.Elements(XName.[Get]("CountryName", "")).Value
-                result.RegionCode = item.Elements(XName.[Get]("RegionCode", "")).Value
-                result.RegionName = item.Elements(XName.[Get]("RegionName", "")).Value
-                result.City = item.Elements(XName.[Get]("City", "")).Value
-                result.ZipCode = item.Elements(XName.[Get]("ZipCode", "")).Value
-                result.TimeZone = item.Elements(XName.[Get]("TimeZone", "")).Value
-                result.Latitude = HelpersBrileVia.Common.StringToDouble(item.Elements(XName.[Get]("Latitude", "")).Value)
-                result.Longitude = HelpersBrileVia.Common.StringToDouble(item.Elements(XName.[Get]("Longitude", "")).Value)
-                result.MetroCode = item.Elements(XName.[Get]("MetroCode", "")).Value
+                result.IP = item.Elements("IP").Value
+                result.CountryCode = item.Elements("CountryCode").Value
+                result.CountryName = item.Elements("CountryName").Value
+                result.RegionCode = item.Elements("RegionCode").Value
+                result.RegionName = item.Elements("RegionName").Value
+                result.City = item.Elements("City").Value
+                result.ZipCode = item.Elements("ZipCode").Value
+                result.TimeZone = item.Elements("TimeZone").Value
+                result.Latitude = Common.StringToDouble(item.Elements("Latitude").Value)
+                result.Longitude = Common.StringToDouble(item.Elements("Longitude").Value)
+                result.MetroCode = item.Elements("MetroCode").Value
 
                 Return result
             Catch
