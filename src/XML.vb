@@ -23,9 +23,9 @@ Public Class XML
         ' Only the value child of the node that selectNodeXPath selects under the root is changed,
         ' e.g. field[id="software_folder_path"].
         Dim updated As Boolean = False
-        Dim nodeSoftwareFolderPath As XmlNode = root.SelectSingleNode(selectNodeXPath)
-        If nodeSoftwareFolderPath IsNot Nothing Then
-            Dim nodeValue As XmlNode = nodeSoftwareFolderPath.SelectSingleNode("value")
+        Dim selectedNode As XmlNode = root.SelectSingleNode(selectNodeXPath)
+        If selectedNode IsNot Nothing Then
+            Dim nodeValue As XmlNode = selectedNode.SelectSingleNode("value")
             If nodeValue IsNot Nothing Then
                 nodeValue.InnerText = value
                 updated = True
@@ -63,13 +63,13 @@ Public Class XML
         End If
 
         'create subpath from next childs
-        Dim xchildnames(childnames.Length - 2) As [String]
+        Dim xchildnames(childnames.Length - 2) As String
 
         For t As Integer = 0 To childnames.Length - 2
             xchildnames.SetValue(childnames(t + 1), t)
         Next
-        Dim subpath As String = [String].Join("/", xchildnames)
-        Return HelpersBrileVia.XML.MakeXPath(doc, child, subpath, "")
+        Dim subpath As String = String.Join("/", xchildnames)
+        Return MakeXPath(doc, child, subpath, "")
     End Function
 
 #End Region
@@ -82,20 +82,16 @@ Public Class XML
                 xmlDoc.Save(mstr)
                 mstr.Position = 0
                 ' ToArray copies the whole buffer whatever Position is.
-                Dim fileContents As Byte() = mstr.ToArray()
-                mstr.Close()
-                mstr.Dispose()
-                Return fileContents
+                Return mstr.ToArray()
             End Using
 
         End Function
 
         Public Shared Function XmlDocToString(xmlDoc As XmlDocument) As String
-            Dim sb As New System.IO.MemoryStream()
-            xmlDoc.Save(sb)
-            Dim result As String = HelpersBrileVia.InOut.MemoryStreamToString(sb, System.Text.Encoding.UTF8)
-            sb.Dispose()
-            sb.Close()
+            Dim mstr As New System.IO.MemoryStream()
+            xmlDoc.Save(mstr)
+            Dim result As String = InOut.MemoryStreamToString(mstr, System.Text.Encoding.UTF8)
+            mstr.Dispose()
 
             ' If the text does not start with the declaration, everything before it is cut off.
             ' Text without a declaration is returned unchanged.
@@ -117,8 +113,8 @@ Public Class XML
             Dim settings As New System.Xml.XmlWriterSettings()
             settings.Encoding = System.Text.Encoding.UTF8
             settings.Indent = True
-            settings.IndentChars = (ChrW(9))
-            settings.NewLineChars = (vbCr + vbLf)
+            settings.IndentChars = vbTab
+            settings.NewLineChars = vbCrLf
             settings.NewLineHandling = System.Xml.NewLineHandling.None
 
             ' The writer has to be disposed before sb is read, or buffered output is missing.
@@ -189,9 +185,9 @@ Public Class XML
             bufferedResponse.Close()
         End Sub
         Public Class Node
-            Public NodeName As [String], InnerXml As [String]
+            Public NodeName As String, InnerXml As String
 
-            Public Sub New(_nodeName As [String], _innerXml As [String])
+            Public Sub New(_nodeName As String, _innerXml As String)
                 NodeName = _nodeName
                 InnerXml = _innerXml
             End Sub
@@ -206,7 +202,7 @@ Public Class XML
         Public Class XmlNodeAttribute
             Public Name As String, Value As String
 
-            Public Sub New(_name As [String], _value As [String])
+            Public Sub New(_name As String, _value As String)
                 Name = _name
                 Value = _value
             End Sub
