@@ -13,7 +13,7 @@ Public Class Structures
 		Public Property CustomerNumber As Integer
 		Public Property CustomerCompany As String
 		Public Property CustomerLanguage As Enums.Language
-		Public Property TranslationsRights As List(Of Structures.Agent.TranslationsRight)
+		Public Property TranslationsRights As List(Of TranslationsRight)
 		''' <summary>
 		''' One permission row per language; the key entry uses LanguageCode 0.
 		''' </summary>
@@ -25,7 +25,7 @@ Public Class Structures
 			Public Property Delete As Boolean
 		End Class
 		Public Sub New()
-			Me.TranslationsRights = New List(Of Structures.Agent.TranslationsRight)
+			Me.TranslationsRights = New List(Of TranslationsRight)
 			Me.GUID = ""
 			Me.AgentType = Enums.AgentType.Agent
 			Me.AgentLevel = Enums.AgentLevel.NotSet
@@ -40,14 +40,14 @@ Public Class Structures
 			Me.CustomerCompany = ""
 			Me.CustomerLanguage = Enums.Language.eng
 			Me.Rights = New ArrayList
-			Me.TranslationsRights = New List(Of Structures.Agent.TranslationsRight)
+			Me.TranslationsRights = New List(Of TranslationsRight)
 		End Sub
 		''' <summary>
 		''' Schemes and AgentLevel are not assigned here, so Schemes stays Nothing and AgentLevel
 		''' keeps the enum's zero value.
 		''' </summary>
 		Public Sub New(ByVal aGUID As String, ByVal aAgentType As Enums.AgentType, ByVal aRights As String, ByVal aTranslationsRights As String, ByVal aFirstname As String, ByVal aLastname As String, ByVal aEmail As String, ByVal aLastLogin As Date, ByVal aCustomerReferer As String, ByVal aCustomerNumber As Integer, ByVal aCustomerCompany As String, ByVal aCustomerLanguage As Enums.Language)
-			Me.TranslationsRights = New List(Of Structures.Agent.TranslationsRight)
+			Me.TranslationsRights = New List(Of TranslationsRight)
 			Me.GUID = aGUID
 			Me.AgentType = aAgentType
 			Me.Rights = New ArrayList
@@ -58,11 +58,11 @@ Public Class Structures
 			Me.CustomerNumber = aCustomerNumber
 			Me.CustomerCompany = aCustomerCompany
 			Me.CustomerLanguage = aCustomerLanguage
-			Me.TranslationsRights = New List(Of Structures.Agent.TranslationsRight)
+			Me.TranslationsRights = New List(Of TranslationsRight)
 			' Types of value 1 or less ignore aRights and aTranslationsRights. They get one key
 			' entry (LanguageCode 0) with read, write and delete, and Rights stays empty.
 			If Not aAgentType > 1 Then
-				Me.TranslationsRights.Add(New Structures.Agent.TranslationsRight With {
+				Me.TranslationsRights.Add(New TranslationsRight With {
 										  .IsKey = True,
 										  .LanguageCode = 0,
 										  .Read = True,
@@ -94,14 +94,14 @@ Public Class Structures
 							' "key" is matched ignoring case and is always stored as LanguageCode
 							' 0 with IsKey set.
 							If String.Equals(_LanguageCode, "key", StringComparison.CurrentCultureIgnoreCase) Then
-								Me.TranslationsRights.Add(New Structures.Agent.TranslationsRight With {
+								Me.TranslationsRights.Add(New TranslationsRight With {
 															   .LanguageCode = 0,
 															   .IsKey = True,
 															   .Read = _Read,
 															   .Write = _Write,
 															   .Delete = _Delete})
 							Else
-								Me.TranslationsRights.Add(New Structures.Agent.TranslationsRight With {
+								Me.TranslationsRights.Add(New TranslationsRight With {
 															   .LanguageCode = CInt(_LanguageCode),
 															   .Read = _Read,
 															   .Write = _Write,
@@ -118,7 +118,7 @@ Public Class Structures
 		''' 0), not the "" values set by the parameterless constructor.
 		''' </summary>
 		Public Sub New(ByVal aGUID As String, ByVal aAgentType As Enums.AgentType, ByVal aRights As String, ByVal aSchemes As String, ByVal aFirstname As String, ByVal aLastname As String, ByVal aEmail As String, ByVal aLastLogin As Date)
-			Me.TranslationsRights = New List(Of Structures.Agent.TranslationsRight)
+			Me.TranslationsRights = New List(Of TranslationsRight)
 			Me.GUID = aGUID
 			Me.AgentType = aAgentType
 			Me.Rights = New ArrayList
@@ -138,7 +138,7 @@ Public Class Structures
 		''' starts Schemes as an empty list.
 		''' </summary>
 		Public Sub New(ByVal aGUID As String, ByVal aAgentType As Enums.AgentType, ByVal aAgentLevel As Enums.AgentLevel, ByVal aRights As String, ByVal aTranslationsRights As String, ByVal aFirstname As String, ByVal aLastname As String, ByVal aEmail As String, ByVal aLastLogin As Date, ByVal aCustomerReferer As String, ByVal aCustomerNumber As Integer, ByVal aCustomerCompany As String, ByVal aCustomerLanguage As Enums.Language)
-			Me.TranslationsRights = New List(Of Structures.Agent.TranslationsRight)
+			Me.TranslationsRights = New List(Of TranslationsRight)
 			Me.GUID = aGUID
 			Me.AgentType = aAgentType
 			Me.AgentLevel = aAgentLevel
@@ -151,9 +151,9 @@ Public Class Structures
 			Me.CustomerNumber = aCustomerNumber
 			Me.CustomerCompany = aCustomerCompany
 			Me.CustomerLanguage = aCustomerLanguage
-			Me.TranslationsRights = New List(Of Structures.Agent.TranslationsRight)
+			Me.TranslationsRights = New List(Of TranslationsRight)
 			If Not aAgentType > 1 Then
-				Me.TranslationsRights.Add(New Structures.Agent.TranslationsRight With {
+				Me.TranslationsRights.Add(New TranslationsRight With {
 										  .IsKey = True,
 										  .LanguageCode = 0,
 										  .Read = True,
@@ -175,14 +175,14 @@ Public Class Structures
 							If _values.Length > 2 Then _Write = _values(2)
 							If _values.Length > 3 Then _Delete = _values(3)
 							If String.Equals(_LanguageCode, "key", StringComparison.CurrentCultureIgnoreCase) Then
-								Me.TranslationsRights.Add(New Structures.Agent.TranslationsRight With {
+								Me.TranslationsRights.Add(New TranslationsRight With {
 														  .LanguageCode = 0,
 														  .IsKey = True,
 														  .Read = _Read,
 														  .Write = _Write,
 														  .Delete = _Delete})
 							Else
-								Me.TranslationsRights.Add(New Structures.Agent.TranslationsRight With {
+								Me.TranslationsRights.Add(New TranslationsRight With {
 														  .LanguageCode = CInt(_LanguageCode),
 														  .Read = _Read,
 														  .Write = _Write,
@@ -282,8 +282,7 @@ Public Class Structures
 				If FileName > "" AndAlso FileName.Contains(".") Then _fileExtension = FileName.Substring(FileName.LastIndexOf("."))
 			End If
 
-			For Each _fileTypeInt As Integer In [Enum].GetValues(GetType(FileTypes))
-				Dim _FileType As UploadFile.FileTypes = CType(_fileTypeInt, FileTypes)
+			For Each _FileType As FileTypes In [Enum].GetValues(GetType(FileTypes))
 				' All dots are removed and the case is ignored, so ".JPG" matches jpg. "jpg" and
 				' "jpeg" are separate members, and an unlisted extension leaves NotSet.
 				If [Enum].GetName(GetType(FileTypes), _FileType).ToLower = LCase(Replace(_fileExtension, ".", "")) Then
@@ -307,8 +306,7 @@ Public Class Structures
 				If FileName > "" AndAlso FileName.Contains(".") Then fileExtension = FileName.Substring(FileName.LastIndexOf("."))
 			End If
 
-			For Each _fileTypeInt As Integer In [Enum].GetValues(GetType(FileTypes))
-				Dim _FileType As UploadFile.FileTypes = CType(_fileTypeInt, FileTypes)
+			For Each _FileType As FileTypes In [Enum].GetValues(GetType(FileTypes))
 				If [Enum].GetName(GetType(FileTypes), _FileType).ToLower = LCase(Replace(fileExtension, ".", "")) Then
 					Me.FileType = _FileType
 					Exit For
